@@ -336,7 +336,7 @@ Public Class mFile
     ''' <param name="mEncoding">字符集，默认为中国</param>
     ''' <param name="errmsg">错误信息</param>
     ''' <remarks></remarks>
-    Public Shared Sub mRead(ByVal mpath As String, ByRef sr As System.IO.StreamReader, ByRef errmsg As String, Optional ByVal mEncoding As Text.Encoding = Nothing)
+    Public Shared Sub mRead(ByVal mpath As String, ByRef sr As System.IO.StreamReader, ByRef errmsg As String, Optional ByVal mEncoding As System.Text.Encoding = Nothing)
         Dim objfile As New System.IO.FileInfo(mpath)
         ' A missing file is created empty so that the reader can always open. Other open
         ' errors propagate, because errmsg is never set here.
@@ -354,7 +354,7 @@ Public Class mFile
     End Sub
 
     '通过数据流来写入
-    Public Shared Sub mWriteFlow(ByVal mpath As String, ByRef sw As System.IO.StreamWriter, ByRef errmsg As String, Optional ByVal mEncoding As Text.Encoding = Nothing)
+    Public Shared Sub mWriteFlow(ByVal mpath As String, ByRef sw As System.IO.StreamWriter, ByRef errmsg As String, Optional ByVal mEncoding As System.Text.Encoding = Nothing)
         Dim objfile As New System.IO.FileInfo(mpath)
         Try
             If objfile.Exists Then mDelete(mpath, errmsg)
@@ -374,7 +374,7 @@ Public Class mFile
     End Sub
 
     '通过数据流在原文件后面追加内容
-    Public Shared Sub mAppendFlow(ByVal mpath As String, ByRef sw As System.IO.StreamWriter, ByRef errmsg As String, Optional ByVal mEncoding As Text.Encoding = Nothing)
+    Public Shared Sub mAppendFlow(ByVal mpath As String, ByRef sw As System.IO.StreamWriter, ByRef errmsg As String, Optional ByVal mEncoding As System.Text.Encoding = Nothing)
 
         Try
             Dim objfile As New System.IO.FileInfo(mpath)
@@ -716,7 +716,7 @@ Public Class mEmail
         If mSmtpServer = "" Then
             '此处mailServer的值来自web.config。
             '如果在email-smtp里填写有邮件服务地址，此处就不用写而直接取那个地址。
-            mGetConfigure("SmtpServer")
+            SmtpMail.SmtpServer = mGetConfigure("SmtpServer")
         Else
             ' SmtpServer is a shared property, so this value persists for later sends in the
             ' same application.

@@ -179,7 +179,7 @@ Public Class mString2
                 i = 1
             End If
         Loop
-        Return arr
+        Return arr & InputString
     End Function
 
     '查找Start，End之间的子字符串，以逗号分隔返回
