@@ -31,7 +31,7 @@ Module GlobalFunction
     Public webServiceUrl As System.Uri
 
     Public ws As webref1.Crm_Service
-    Public mServerName As String = "cn1.service.example"
+    Public mServerName As String = If(Crm_Ixlavel.DataAccess.mGlobals.mGetConfigure("ServerName"), "cn1.service.example")
     ''' <summary>
     ''' Returns True only when mServerName resolves through DNS; any exception counts as offline.
     ''' </summary>
