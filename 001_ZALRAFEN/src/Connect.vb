@@ -298,8 +298,8 @@ Imports Crm_Ixlavel.DataAccess
                                                     mupdateindex = 1
                                                     ReDim mupdateobject(UBound(mupdateobject)).fields(0)
                                                 Else
-                                                    mupdateindex = UBound(mupdateobject(UBound(mupdateobject)).fields) + 1
-                                                    ReDim Preserve mupdateobject(UBound(mupdateobject)).fields(mupdateindex)
+                                                    mupdateindex = UBound(mupdateobject(UBound(mupdateobject)).fields) + 2
+                                                    ReDim Preserve mupdateobject(UBound(mupdateobject)).fields(mupdateindex - 1)
 
                                                 End If
 

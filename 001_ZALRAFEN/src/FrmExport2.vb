@@ -193,8 +193,8 @@ Public Class FrmExport2
             Dim mcount As Integer = mFields.Length
             ' The count is returned as text, so three fields give "3".
             mRet = CStr(mcount)
+            CType(Me.ParentForm(), mainExport).mOpen("3")
         End If
-        CType(Me.ParentForm(), mainExport).mOpen("3")
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

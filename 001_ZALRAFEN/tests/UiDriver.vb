@@ -1,22 +1,27 @@
-' Plays the add-in's user: each step waits, on the timer of the thread that shows the dialogs,
-' until it can act on an open form, then acts; the step is taken off before it acts, since an
-' act may open a modal dialog that runs the next steps.
+' Plays the add-in's user: each step waits, on a timer of the thread that shows the dialogs,
+' until it can act on an open form, then acts. The act is posted to run outside the timer's
+' tick, since it may open a modal dialog in which the next steps run.
 Public Class UiDriver
     Private ReadOnly steps As New Queue(Of KeyValuePair(Of Func(Of Boolean), Action))
     Private WithEvents clock As New Timer With {.Interval = 150}
     Private failure As Exception
+    Private deadline As Date
+    Private ReadOnly poster As New Control
+    Private posted As Boolean
 
     Public Sub Add(ByVal ready As Func(Of Boolean), ByVal act As Action)
         steps.Enqueue(New KeyValuePair(Of Func(Of Boolean), Action)(ready, act))
     End Sub
 
-    ' Runs start (a menu button, say) with the steps playing, waits until all are done.
-    Public Sub Run(ByVal start As Action, Optional ByVal seconds As Integer = 30)
+    ' Runs start (a menu button, say) with the steps playing, waits until all are done; past
+    ' the deadline the open forms are closed and the run fails.
+    Public Sub Run(ByVal start As Action, Optional ByVal seconds As Integer = 60)
+        deadline = Now.AddSeconds(seconds)
+        poster.CreateControl()
         clock.Start()
         Try
             start()
-            Dim limit As Date = Now.AddSeconds(seconds)
-            Do While steps.Count > 0 AndAlso failure Is Nothing AndAlso Now < limit
+            Do While steps.Count > 0 AndAlso failure Is Nothing AndAlso Now < deadline
                 Application.DoEvents()
                 Threading.Thread.Sleep(20)
             Loop
@@ -29,12 +34,25 @@ Public Class UiDriver
 
     Private Sub clock_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles clock.Tick
         Try
-            If steps.Count > 0 AndAlso steps.Peek().Key.Invoke() Then steps.Dequeue().Value.Invoke()
+            If Now > deadline Then Throw New TimeoutException(steps.Count & " steps not done")
+            If Not posted AndAlso steps.Count > 0 AndAlso steps.Peek().Key.Invoke() Then
+                posted = True
+                poster.BeginInvoke(New Action(Of Action)(AddressOf Act), steps.Dequeue().Value)
+            End If
         Catch ex As Exception
-            failure = ex
+            If failure Is Nothing Then failure = ex
             For Each f As Form In OpenForms()
                 f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
             Next
+        End Try
+    End Sub
+
+    Private Sub Act(ByVal act As Action)
+        posted = False
+        Try
+            act()
+        Catch ex As Exception
+            If failure Is Nothing Then failure = ex
         End Try
     End Sub
 
@@ -60,8 +78,10 @@ Public Class UiDriver
         f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
     End Sub
 
-    ' The control with this name inside parent.
-    Public Shared Function Ctl(ByVal parent As Control, ByVal name As String) As Object
-        Return parent.Controls.Find(name, True)(0)
+    ' The control with this name on the open form with formName, or Nothing.
+    Public Shared Function Find(ByVal formName As String, ByVal name As String) As Object
+        Dim f As Form = Form(formName)
+        If f Is Nothing Then Return Nothing
+        Return f.Controls.Find(name, True).FirstOrDefault()
     End Function
 End Class
