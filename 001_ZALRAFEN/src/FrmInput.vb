@@ -24,6 +24,7 @@ Public Class FrmInput
 
 
     Private Sub mUpdateData()
+        Timer1.Enabled = True
         If Not IsNothing(ds) Then
             ds.Clear()
         End If

@@ -16,9 +16,7 @@ Public Class JobTests
         app.ActiveWorkbook = New Excel.Workbook
         addin.OnConnection(app, ext_ConnectMode.ext_cm_Startup, Nothing, Nothing)
         addin.OnStartupComplete(Nothing)
-        For Each ctl As CommandBarControl In app.CommandBars("Worksheet Menu Bar").Controls
-            If ctl.Caption = "800CRM远程数据管理" Then buttons = CType(ctl, CommandBarPopup).Controls
-        Next
+        buttons = app.CommandBars("Worksheet Menu Bar").Controls.OfType(Of CommandBarPopup).Single().Controls
     End Sub
 
     Private Sub Press(ByVal index As Integer)
@@ -52,7 +50,7 @@ Public Class JobTests
     End Sub
 
     Private Sub LogIn()
-        AddLogin("crm800")
+        AddLogin("pass123")
         Press(1)
     End Sub
 

@@ -7,7 +7,7 @@ CREATE TABLE fields (object TEXT NOT NULL, name TEXT NOT NULL, label TEXT NOT NU
   selectable INTEGER NOT NULL, pos INTEGER NOT NULL, PRIMARY KEY (object, name));
 
 INSERT INTO orgs VALUES ('demo', '127.0.0.1');
-INSERT INTO users VALUES (1001, 'demo', 'admin', 'crm800'), (1002, 'demo', 'sales', 'sales1');
+INSERT INTO users VALUES (1001, 'demo', 'admin', 'pass123'), (1002, 'demo', 'sales', 'sales1');
 
 INSERT INTO objects VALUES ('account', '客户', 1), ('opportunity', '销售机会', 2);
 INSERT INTO fields VALUES
