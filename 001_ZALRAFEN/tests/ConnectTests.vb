@@ -1,7 +1,3 @@
-Imports Extensibility
-Imports Microsoft.Office.Core
-Imports Excel = Microsoft.Office.Interop.Excel
-
 Public Class ConnectTests
     ' The menus on the bar: the stand-in's bar holds only what the add-in puts there.
     Private Shared Function Menus(ByVal app As Excel.Application) As List(Of CommandBarPopup)

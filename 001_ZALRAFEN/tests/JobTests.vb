@@ -1,7 +1,3 @@
-Imports Extensibility
-Imports Microsoft.Office.Core
-Imports Excel = Microsoft.Office.Interop.Excel
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' The login, query and update jobs, run through the add-in's menu and forms against the CRM
@@ -132,6 +128,38 @@ Public Class JobTests
         Dim sheet As Excel.Worksheet = app.ActiveWorkbook.ActiveSheet
         Assert.Equal(New Integer() {1, 6}, sheet.BoldRows.OrderBy(Function(r) r).ToArray())
         Assert.Equal(RGB(200, 200, 200), sheet.RowColors(6))
+    End Sub
+
+    <Fact>
+    Public Sub PageTwoMovesAndOrdersTheChosenFields()
+        LogIn()
+        AddPickObject("客户")
+        ui.Add(Ready("mainExport", "destls"),
+               Sub()
+                   Dim source As ListBox = UiDriver.Find("mainExport", "sourcels"), dest As ListBox = UiDriver.Find("mainExport", "destls")
+                   Dim move = Sub(list As ListBox, label As String, button As String)
+                                  list.ClearSelected()
+                                  list.SetSelected(list.Items.IndexOf(label), True)
+                                  UiDriver.Find("mainExport", button).PerformClick()
+                              End Sub
+                   source.SetSelected(1, True)
+                   source.SetSelected(3, True)
+                   UiDriver.Find("mainExport", "btnAdd").PerformClick()
+                   move(source, "客户名称", "btnAdd")
+                   Assert.Equal(New Object() {"市场份额", "城市", "客户名称"}, dest.Items.Cast(Of Object).ToArray())
+                   move(dest, "客户名称", "btnTop")
+                   move(dest, "客户名称", "btnNext")
+                   Assert.Equal(New Object() {"市场份额", "客户名称", "城市"}, dest.Items.Cast(Of Object).ToArray())
+                   move(dest, "市场份额", "btnBottom")
+                   move(dest, "城市", "btnPrev")
+                   Assert.Equal(New Object() {"城市", "客户名称", "市场份额"}, dest.Items.Cast(Of Object).ToArray())
+                   move(dest, "城市", "btnDel")
+                   Assert.Equal(New Object() {"员工人数", "城市"}, source.Items.Cast(Of Object).ToArray())
+                   UiDriver.Find("mainExport", "btnGo").PerformClick()
+               End Sub)
+        AddSearch(Nothing, Nothing, "")
+        Press(2)
+        Assert.Equal(New String() {"编号", "客户名称", "市场份额", ""}, Cells("A1", "B1", "C1", "D1"))
     End Sub
 
     <Fact>

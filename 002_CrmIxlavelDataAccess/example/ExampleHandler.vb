@@ -1,6 +1,3 @@
-Imports System.Web
-Imports Crm_Ixlavel.DataAccess
-
 ''' <summary>
 ''' The library's example: example.axd?do=code, upload (a POSTed image, with id), show (id, fs=1
 ''' for the thumbnail) or path (name of a setting) runs the library's calls that need a current

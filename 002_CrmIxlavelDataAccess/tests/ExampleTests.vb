@@ -1,6 +1,3 @@
-Imports System.Drawing
-Imports System.Net
-
 ' The library's example (example/), served at /crmlib by stubs/crm_server/start, which the
 ' README's test command runs.
 Public Class ExampleTests

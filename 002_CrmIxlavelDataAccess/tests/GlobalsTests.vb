@@ -1,5 +1,3 @@
-Imports System.Drawing
-
 Public Class GlobalsTests
     <Fact>
     Public Sub ReadsSettingsColoursAndWritesTheLog()

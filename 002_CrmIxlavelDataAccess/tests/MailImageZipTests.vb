@@ -1,8 +1,3 @@
-Imports System.Drawing
-Imports System.IO.Compression
-Imports System.Web.Mail
-Imports System.Web.UI.WebControls
-
 Public Class MailImageZipTests
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "crmzip" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
 

@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 ' The SMTP server that the mail test starts on 127.0.0.1:25: it takes one message and keeps it.
 Public Class SmtpSink
     Private ReadOnly listener As New TcpListener(IPAddress.Loopback, 25)

@@ -1,6 +1,3 @@
-Imports System.Globalization
-Imports System.Threading
-
 Public Class TextTests
     <Fact>
     Public Sub CleansAndShowsText()

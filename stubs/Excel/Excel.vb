@@ -1,8 +1,6 @@
 ' Stand-in for Excel: its application, workbook and worksheet objects, which can't be had here.
 ' Only what the add-in uses; a worksheet keeps its cells' values, and the bold and colour of
 ' whole rows, so that a host can show them and read back what the add-in wrote.
-Imports Microsoft.Office.Core
-Imports CellKey = System.Tuple(Of Integer, Integer)
 
 Namespace Microsoft.Office.Interop.Excel
     Public Class Application

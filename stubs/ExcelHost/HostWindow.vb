@@ -1,9 +1,6 @@
 ' Stand-in for Excel, the add-in's host: it opens a workbook with one empty sheet, makes the
 ' add-in by its ProgId and calls it as Excel does, and shows one window: a menu bar that mirrors
 ' the "Worksheet Menu Bar" command bar and a grid that mirrors the active sheet.
-Imports Extensibility
-Imports Microsoft.Office.Core
-Imports Excel = Microsoft.Office.Interop.Excel
 
 Public Module Program
     <STAThread()>

@@ -1,9 +1,6 @@
 ' Stand-in for the CRM web service (crm_service.asmx) that the add-in calls, which can't be
 ' had: the same SOAP contract as the add-in's webref1 proxy, doing the work against a SQLite
 ' database that is made afresh from crm.sql when the service starts.
-Imports System.Web
-Imports System.Web.Services
-Imports Mono.Data.Sqlite
 
 <WebService([Namespace]:="http://tempuri.org/")>
 Public Class Crm_Service

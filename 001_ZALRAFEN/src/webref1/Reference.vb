@@ -1,6 +1,3 @@
-Imports System.Web.Services
-Imports System.Web.Services.Protocols
-
 Namespace webref1
     ''' <summary>
     ''' Client of the CRM service, crm_service.asmx, as the web reference to it gives: its calls
