@@ -2,7 +2,6 @@
 ' mZip calls, doing the zip work through System.IO.Compression.
 Public Class C1ZipFile
     Private mPath As String
-    Private mEntries As C1ZipEntryCollection
 
     Public Shared Function IsZipFile(ByVal fileName As String) As Boolean
         Try

@@ -35,7 +35,6 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly CellValues As New Collections.Generic.Dictionary(Of CellKey, Object)
         Public ReadOnly BoldRows As New Collections.Generic.HashSet(Of Integer)
         Public ReadOnly RowColors As New Collections.Generic.Dictionary(Of Integer, Integer)
-        Public SelectedRow As Integer
 
         ' "B3", or the cells from Cell1 to Cell2; Missing.Value counts as no Cell2.
         Public ReadOnly Property Range(ByVal Cell1 As Object, Optional ByVal Cell2 As Object = Nothing) As Range
@@ -102,8 +101,8 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
+        ' The host shows no selection.
         Public Sub [Select]()
-            mSheet.SelectedRow = mRow1
         End Sub
 
         Public Sub ClearContents()
@@ -122,10 +121,7 @@ Namespace Microsoft.Office.Interop.Excel
             mSheet = sheet : mRow1 = row1 : mRow2 = row2
         End Sub
 
-        Public Property Bold() As Boolean
-            Get
-                Return mSheet.BoldRows.Contains(mRow1)
-            End Get
+        Public WriteOnly Property Bold() As Boolean
             Set(ByVal v As Boolean)
                 For r As Integer = mRow1 To mRow2
                     If v Then mSheet.BoldRows.Add(r) Else mSheet.BoldRows.Remove(r)
@@ -143,12 +139,7 @@ Namespace Microsoft.Office.Interop.Excel
             mSheet = sheet : mRow1 = row1 : mRow2 = row2
         End Sub
 
-        Public Property Color() As Object
-            Get
-                Dim c As Integer
-                mSheet.RowColors.TryGetValue(mRow1, c)
-                Return c
-            End Get
+        Public WriteOnly Property Color() As Object
             Set(ByVal v As Object)
                 For r As Integer = mRow1 To mRow2
                     mSheet.RowColors(r) = CInt(v)

@@ -1,13 +1,11 @@
 ' Stand-in for Excel: the add-in interface that the host calls, which can't be had here.
 Namespace Extensibility
     Public Enum ext_ConnectMode
-        ext_cm_AfterStartup = 0
         ext_cm_Startup = 1
     End Enum
 
     Public Enum ext_DisconnectMode
         ext_dm_HostShutdown = 0
-        ext_dm_UserClosed = 1
     End Enum
 
     Public Interface IDTExtensibility2
