@@ -107,8 +107,9 @@ Public Class HostWindow
             If Sheet.BoldRows.Contains(r) Then row.DefaultCellStyle.Font = New Font(grid.Font, FontStyle.Bold)
             If Sheet.RowColors.ContainsKey(r) Then row.DefaultCellStyle.BackColor = ColorTranslator.FromOle(Sheet.RowColors(r))
         Next
+        ' The grid gets a cell's text: a cell that holds a number then takes any text, as in Excel.
         For Each cell As KeyValuePair(Of Tuple(Of Integer, Integer), Object) In Sheet.CellValues
-            If cell.Key.Item2 <= grid.Columns.Count Then grid.Rows(cell.Key.Item1 - 1).Cells(cell.Key.Item2 - 1).Value = cell.Value
+            If cell.Key.Item2 <= grid.Columns.Count Then grid.Rows(cell.Key.Item1 - 1).Cells(cell.Key.Item2 - 1).Value = Convert.ToString(cell.Value)
         Next
         showing = False
     End Sub
