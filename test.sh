@@ -4,7 +4,9 @@
 cd "$(dirname "$0")" || exit 1
 dotnet build Crm.slnx -nologo -v q || exit 1
 stubs/crm_server/start || { stubs/crm_server/stop; exit 1; }
-MONO_IOMAP=all xvfb-run -a dotnet test Crm.slnx --no-build
+# -noreset: the library's tests draw images, and System.Drawing connects to the display and
+# leaves again; a reset of Xvfb then would refuse the add-in's forms that connect meanwhile.
+MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" dotnet test Crm.slnx --no-build
 status=$?
 stubs/crm_server/stop
 exit $status
