@@ -7,6 +7,7 @@ Public Class JobTests
     Private ReadOnly addin As New Connect
     Private ReadOnly buttons As CommandBarControls
     Private ReadOnly ui As New UiDriver
+    Private report As String
 
     Public Sub New()
         app.ActiveWorkbook = New Excel.Workbook
@@ -85,6 +86,24 @@ Public Class JobTests
                    If op IsNot Nothing Then opc.SelectedIndex = opc.Items.IndexOf(op)
                    UiDriver.Find("mainExport", "va0").Text = value
                    UiDriver.Find("mainExport", "btnSearch").PerformClick()
+               End Sub)
+    End Sub
+
+    ' The update dialog: checks what it lists, sends it, keeps its report once the query has run
+    ' again, and closes.
+    Private Sub AddSend(ByVal check As Action)
+        Dim data As Reflection.FieldInfo = GetType(Connect).Assembly.GetType("_ZALRAFEN.GlobalFunction").GetField("ds")
+        Dim before As Object = Nothing
+        ui.Add(Ready("FrmInput", "Button1"),
+               Sub()
+                   check()
+                   before = data.GetValue(Nothing)
+                   UiDriver.Find("FrmInput", "Button1").PerformClick()
+               End Sub)
+        ui.Add(Function() data.GetValue(Nothing) IsNot before,
+               Sub()
+                   report = UiDriver.Find("FrmInput", "mupdate").Text
+                   UiDriver.Find("FrmInput", "Button3").PerformClick()
                End Sub)
     End Sub
 
@@ -187,20 +206,10 @@ Public Class JobTests
         sheet.Range("A7").Value = "new"
         sheet.Range("B7").Value = "展会合作"
         sheet.Range("C7").Value = "30000"
-        Dim data As Reflection.FieldInfo = GetType(Connect).Assembly.GetType("_ZALRAFEN.GlobalFunction").GetField("ds")
-        Dim before As Object = Nothing, report As String = Nothing
-        ui.Add(Ready("FrmInput", "Button1"),
-               Sub()
-                   Assert.Contains("共修改1条记录", UiDriver.Find("FrmInput", "mupdate").Text)
-                   Assert.Contains("共新建1条记录", UiDriver.Find("FrmInput", "mupdate").Text)
-                   before = data.GetValue(Nothing)
-                   UiDriver.Find("FrmInput", "Button1").PerformClick()
-               End Sub)
-        ui.Add(Function() data.GetValue(Nothing) IsNot before,
-               Sub()
-                   report = UiDriver.Find("FrmInput", "mupdate").Text
-                   UiDriver.Find("FrmInput", "Button3").PerformClick()
-               End Sub)
+        AddSend(Sub()
+                    Assert.Contains("共修改1条记录", UiDriver.Find("FrmInput", "mupdate").Text)
+                    Assert.Contains("共新建1条记录", UiDriver.Find("FrmInput", "mupdate").Text)
+                End Sub)
         Press(3)
         Assert.Contains("共更新1条记录，更新情况如下：" & vbCrLf & "记录ID:3" & vbCrLf & "状态:成功", report)
         Assert.Contains("共创建1条记录", report)
@@ -212,5 +221,20 @@ Public Class JobTests
         Dim row As DataRow = ws.query("select title, amount from opportunity where id = 3").Tables("result").Rows(0)
         Assert.Equal("仓储系统二期", row("title"))
         Assert.Equal(450000.0, CDbl(row("amount")))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateShowsTheServiceRefusingAValue()
+        LogIn()
+        AddPickObject("销售机会")
+        AddPickFields("可能性")
+        AddSearch("可能性", "等于", "50")
+        Press(2)
+        Assert.Equal(New String() {"4", "50"}, Cells("A2", "B2"))
+        app.ActiveWorkbook.ActiveSheet.Range("B2").Value = "abc"
+        AddSend(Sub() Assert.Contains("共修改1条记录", UiDriver.Find("FrmInput", "mupdate").Text))
+        Press(3)
+        Assert.Contains("记录ID:4" & vbCrLf & "状态:失败" & vbCrLf & "出错情况:" & vbCrLf & "错误代码:INVALID_FIELD_VALUE错误信息:不是数字: probability=abc", report)
+        Assert.Equal(New String() {"4", "50"}, Cells("A2", "B2"))
     End Sub
 End Class
