@@ -1,12 +1,16 @@
 #!/bin/bash
-# The project's test command: builds everything, starts the CRM service stand-in, runs all
-# tests under Mono (the add-in's forms under Xvfb), then stops the service stand-in.
+# The project's test command: builds everything, starts the CRM service stand-in, runs the
+# library's tests, then the add-in's alone under Xvfb (its forms need a display), all under
+# Mono, then stops the service stand-in. A test that runs past 3 minutes is ended and named.
 cd "$(dirname "$0")" || exit 1
 dotnet build Crm.slnx -nologo -v q || exit 1
 stubs/crm_server/start || { stubs/crm_server/stop; exit 1; }
-# -noreset: the library's tests draw images, and System.Drawing connects to the display and
-# leaves again; a reset of Xvfb then would refuse the add-in's forms that connect meanwhile.
-MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" dotnet test Crm.slnx --no-build
+export MONO_IOMAP=all
+options="--no-build --blame-hang-timeout 180s --blame-hang-dump-type none"
+dotnet test 002_CrmIxlavelDataAccess/tests $options
 status=$?
+# -noreset: a display connection that the drawing code opens and closes can't reset the server
+# while the add-in's forms connect.
+xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" dotnet test 001_ZALRAFEN/tests $options || status=1
 stubs/crm_server/stop
 exit $status
