@@ -35,6 +35,8 @@ Public Class mGlobals
         Dim sw As System.IO.StreamWriter
         Dim errmsg As String
         mFile.mAppendFlow(mpath, sw, errmsg)
+        ' A log that can't be opened is skipped, so the logger itself never fails.
+        If IsNothing(sw) Then Exit Sub
         sw.WriteLine(err)
         sw.Close()
     End Sub
@@ -450,6 +452,7 @@ Public Class mExeSQL
             Return DT
         Catch ex As Exception
             errmsg = ex.Message.ToString
+            If Not IsNothing(Conn) Then Conn.Close()
             If mlog Then mGlobals.mLog(ex, mSqlStr)
         End Try
     End Function
@@ -469,6 +472,7 @@ Public Class mExeSQL
             Return DS
         Catch ex As Exception
             errmsg = ex.Message.ToString
+            If Not IsNothing(Conn) Then Conn.Close()
             If mlog Then mGlobals.mLog(ex, mSqlStr)
         End Try
     End Function
@@ -488,6 +492,7 @@ Public Class mExeSQL
             Return DA
         Catch ex As Exception
             errmsg = ex.Message.ToString
+            If Not IsNothing(Conn) Then Conn.Close()
             If mlog Then mGlobals.mLog(ex, mSqlStr)
         End Try
     End Function
@@ -585,6 +590,7 @@ Public Class mExeSQL
             Conn.Close()
         Catch ex As Exception
             errmsg = ex.Message.ToString
+            If Not IsNothing(Conn) Then Conn.Close()
             If mlog Then mGlobals.mLog(ex, mSqlStr)
         End Try
     End Sub

@@ -33,7 +33,7 @@ Public Class ValidateCode
             mBitmap.Save(ms, ImageFormat.Png)
             With HttpContext.Current.Response
                 .ClearContent()
-                .ContentType = "image/jpeg"
+                .ContentType = "image/png"
                 .BinaryWrite(ms.ToArray())
             End With
             g.Dispose()
@@ -66,12 +66,16 @@ End Class
 
 Public Class mImage
     Private Function createThumnail(ByVal ImageStream As Stream, ByVal tWidth As Double, ByVal tHeight As Double) As Stream
+        ' The upload was read already for its size, so it is read again from its start.
+        ImageStream.Position = 0
         Dim mSource As Image = Image.FromStream(ImageStream)
         Dim mOutput As New Bitmap(mSource, CInt(tWidth), CInt(tHeight))
         Dim ms As New MemoryStream
         mOutput.Save(ms, ImageFormat.Jpeg)
         mSource.Dispose()
         mOutput.Dispose()
+        ' The caller reads the thumbnail from its start.
+        ms.Position = 0
         Return ms
     End Function
 
@@ -88,7 +92,7 @@ Public Class mImage
         mBitmap.Save(ms, ImageFormat.Png)
         mBitmap.Dispose()
         HttpContext.Current.Response.ClearContent()
-        HttpContext.Current.Response.ContentType = "image/jpeg"
+        HttpContext.Current.Response.ContentType = "image/png"
         HttpContext.Current.Response.BinaryWrite(ms.ToArray())
         HttpContext.Current.Response.End()
         ms.Close()
@@ -110,9 +114,11 @@ Public Class mImage
         mHeight = mBitmap.Height
         Try
             mThumb = createThumnail(mStream, mWidth, mHeight)
+            mBitmap.Dispose()
             mBitmap = New Bitmap(mThumb)
             mBitmap.Save(mImgPath)
             mThumb = createThumnail(mStream, mWidth / 2, mHeight / 2)
+            mBitmap.Dispose()
             mBitmap = New Bitmap(mThumb)
             mBitmap.Save(mSmallPath)
         Catch ex As Exception

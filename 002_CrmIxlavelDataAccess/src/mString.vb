@@ -35,14 +35,16 @@ Public Class mString
         If mImgSrc <> "" Then
             Dim mImgArr() As String = mImgSrc.Split(",")
             For Each mImg As String In mImgArr
-                If Not Left(mImg, 7) = "http://" Then
+                If Not Left(mImg, 7) = "http://" AndAlso Not Left(mImg, 8) = "https://" Then
                     mImgnew = Replace(mImg, "http://" & sweburl, "", 1, -1, CompareMethod.Text)
                     If Left(mImgnew, 1) = "/" Then
                         mImgnew = "http://" & sweburl & mImgnew
                     Else
                         mImgnew = "http://" & sweburl & "/" & mImgnew
                     End If
-                    shtml = Replace(shtml, mImg, mImgnew, 1, -1, CompareMethod.Text)
+                    ' Only src values that are the whole of mImg change, so a repeated or a longer
+                    ' path is not rewritten twice.
+                    shtml = Regex.Replace(shtml, "(src\s*=\s*[""']?)" & Regex.Escape(mImg) & "(?=[""'\s>]|$)", Function(m As Match) m.Groups(1).Value & mImgnew, RegexOptions.IgnoreCase)
                 End If
             Next
         End If
@@ -138,6 +140,7 @@ Public Class mString
         ' 去除首尾空格
         mvalue = mTrim(mvalue)
         If Not mvalue = "" Then
+            mvalue = WebUtility.HtmlEncode(mvalue)
             Return "<a href='mailto:" & mvalue & "'>" & mvalue & "</a>"
         Else
             Return ""
@@ -149,7 +152,11 @@ Public Class mString
         ' 去除首尾空格
         mvalue = mTrim(mvalue)
         If Not mvalue = "" Then
-            Return "<a href='" & mvalue & "' target='_blank'>" & mvalue & "</a>"
+            ' A value with a scheme other than http, https, ftp or mailto is shown as text, not as a link.
+            Dim mscheme As Integer = mvalue.IndexOfAny(":/?#".ToCharArray)
+            Dim mtext As String = WebUtility.HtmlEncode(mvalue)
+            If mscheme > -1 AndAlso mvalue.Chars(mscheme) = ":" AndAlso System.Array.IndexOf(New String() {"http", "https", "ftp", "mailto"}, mvalue.Substring(0, mscheme).ToLower) = -1 Then Return mtext
+            Return "<a href='" & mtext & "' target='_blank'>" & mtext & "</a>"
         Else
             Return ""
         End If

@@ -12,13 +12,15 @@ Public Class mString2
             Dim mImgArr() As String = mImgSrc.Split(",")
             For Each mImg As String In mImgArr
                 Dim mImgnew As String = Replace(mImg, "http://" & sweburl, "", 1, -1, CompareMethod.Text)
-                If Not Left(mImg, 7) = "http://" Then
+                If Not Left(mImg, 7) = "http://" AndAlso Not Left(mImg, 8) = "https://" Then
                     If Left(mImgnew, 1) = "/" Then
                         mImgnew = "http://" & sweburl & mImgnew
                     Else
                         mImgnew = "http://" & sweburl & "/" & mImgnew
                     End If
-                    shtml = Replace(shtml, mImg, mImgnew, 1, -1, CompareMethod.Text)
+                    ' Only src values that are the whole of mImg change, so a repeated or a longer
+                    ' path is not rewritten twice.
+                    shtml = Regex.Replace(shtml, "(src\s*=\s*[""']?)" & Regex.Escape(mImg) & "(?=[""'\s>]|$)", Function(m As Match) m.Groups(1).Value & mImgnew, RegexOptions.IgnoreCase)
                 End If
             Next
         End If
@@ -164,7 +166,7 @@ Public Class mString2
         Dim i As Integer
         Dim CurPos As Integer
         Dim arr As String
-        i = 1 '起始插入位置 
+        i = 0 '起始插入位置 
         CurPos = 0 '已插入次数 
         Do While 1
             i = InputString.IndexOf(MatchString, i)
@@ -176,7 +178,7 @@ Public Class mString2
                 InputString = Right(InputString, InputString.Length - i)
                 If InputString.Length < MatchString.Length Then Exit Do
                 CurPos = 0
-                i = 1
+                i = 0
             End If
         Loop
         Return arr & InputString
@@ -265,7 +267,8 @@ Public Class mString2
             If (varEnd = 0) Then Exit Do
             varOldStr = Mid(InputString, varPos, varEnd - varPos)
             InputString = Replace(InputString, varOldStr, ReplaceString)
-            varNextPos = varEnd
+            ' The next search starts after the replacement, in the changed string.
+            varNextPos = varPos + Len(ReplaceString)
         Loop
         Return InputString
     End Function

@@ -47,11 +47,12 @@ Public Class mZip
         Dim mRoot As String
         If mBase Is Nothing OrElse mBase = "" Then
             mRoot = Directory.GetCurrentDirectory()
-            If Not mRoot.EndsWith(Path.DirectorySeparatorChar.ToString()) Then
-                mRoot = mRoot & Path.DirectorySeparatorChar
-            End If
         Else
             mRoot = Path.GetFullPath(mBase)
+        End If
+        ' With the separator, a sibling folder whose name starts with the base's is not inside it.
+        If Not mRoot.EndsWith(Path.DirectorySeparatorChar.ToString()) Then
+            mRoot = mRoot & Path.DirectorySeparatorChar
         End If
         Dim mFull As String = Path.GetFullPath(mTarget)
         If mFull.Length <= mRoot.Length Then

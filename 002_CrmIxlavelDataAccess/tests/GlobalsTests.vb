@@ -11,6 +11,9 @@ Public Class GlobalsTests
         Dim lines As String() = File.ReadAllLines("data/log/mylog.txt")
         Assert.Equal(before + 2, lines.Length)
         Assert.Equal("second", lines(lines.Length - 1))
+        Using File.Open("data/log/mylog.txt", FileMode.Open, FileAccess.Read, FileShare.None)
+            mGlobals.mWriteLog("while the log is locked")
+        End Using
     End Sub
 
     <Fact>

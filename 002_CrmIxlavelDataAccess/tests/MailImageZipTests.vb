@@ -98,6 +98,8 @@ Public Class MailImageZipTests
         z.mExtract(dir & "out" & Path.DirectorySeparatorChar, list)
         Assert.Equal(New Object() {dir & "out/ok.txt"}, list.ToArray())
         Assert.False(File.Exists(dir & "evil.txt"))
+        z.mExtract(dir & "out", list)
+        Assert.False(File.Exists(dir & "outok.txt"))
         File.WriteAllText(dir & "bad.zip", "not a zip")
         z.mOpenZip(err, dir & "bad.zip")
         Assert.Equal("无效文件", err)

@@ -6,6 +6,9 @@ Public Class TextTests
         Assert.Equal("12%", mString.mPercent(" 12 "))
         Assert.Equal("<a href='mailto:a@b.cn'>a@b.cn</a>", mString.mEmail(" a@b.cn "))
         Assert.Equal("<a href='http://x.cn' target='_blank'>http://x.cn</a>", mString.mHref("http://x.cn"))
+        Assert.Equal("<a href='mailto:a&lt;b&gt;@b.cn'>a&lt;b&gt;@b.cn</a>", mString.mEmail("a<b>@b.cn"))
+        Assert.Equal("<a href='x.cn/?a=1&amp;b=&lt;i&gt;' target='_blank'>x.cn/?a=1&amp;b=&lt;i&gt;</a>", mString.mHref("x.cn/?a=1&b=<i>"))
+        Assert.Equal("JavaScript:void(0)", mString.mHref("JavaScript:void(0)"))
         Assert.Equal("是", mString.mCheck(1))
         Assert.Equal(12.5D, mString.mInt("12.5"))
         Assert.Equal("7", mString.mIntview("7"))
@@ -70,6 +73,7 @@ Public Class TextTests
         Assert.Equal("a,b", mString2.mGetMidStr("[a] [b] [c", "[", "]"))
         Assert.Equal(New String() {"a", "b"}, mString2.mGetMidStrA("[a] [b] [c", "[", "]"))
         Assert.Equal("id=?;name=?;", mString2.mClearString("id=1;name=two;", "=", ";", "=?"))
+        Assert.Equal("a=;b=;c=;", mString2.mClearString("a=123;b=4;c=5;", "=", ";", "="))
         Assert.Equal("~Hithere~", mString2.mFilter("<style>p{}</style><p>Hi &amp; there</p>"))
     End Sub
 
@@ -83,6 +87,13 @@ Public Class TextTests
         Dim s2 As String = html
         mString.mFilterImg(s2)
         Assert.Equal(expected, s2)
+        Dim repeated As String = "<img src='a.gif'><img src='p/a.gif'><img src='a.gif'><img src='https://x.cn/d.gif'>"
+        expected = "<img src='http://www.crm.test/a.gif'><img src='http://www.crm.test/p/a.gif'><img src='http://www.crm.test/a.gif'><img src='https://x.cn/d.gif'>"
+        Dim s3 As String = repeated, s4 As String = repeated
+        mString2.mFilterImg(s3)
+        mString.mFilterImg(s4)
+        Assert.Equal(expected, s3)
+        Assert.Equal(expected, s4)
     End Sub
 
     <Fact>
