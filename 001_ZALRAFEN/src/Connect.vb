@@ -241,8 +241,8 @@ Imports Crm_Ixlavel.DataAccess
                                     mupdateindex = 1
                                     ReDim mnewobject(UBound(mnewobject)).fields(0)
                                 Else
-                                    mupdateindex = UBound(mnewobject(UBound(mnewobject)).fields) + 1
-                                    ReDim Preserve mnewobject(UBound(mnewobject)).fields(mupdateindex)
+                                    ' The fields are sized above to one slot a column.
+                                    mupdateindex = mcol
                                 End If
                                 mnewobject(UBound(mnewobject)).fields(mupdateindex - 1) = New webref1.sobjectField
                                 mnewobject(UBound(mnewobject)).fields(mupdateindex - 1).fieldname = dt.Columns(mcol).ColumnName
@@ -321,11 +321,12 @@ Imports Crm_Ixlavel.DataAccess
 
                 Next
 
-                ' After the input dialog the sheet is redrawn from ds. Any exception in the scan
-                ' or the dialog is swallowed and nothing is redrawn.
+                ' After the input dialog the sheet is redrawn from ds. An exception in the scan
+                ' or the dialog is shown and nothing is redrawn.
                 mFrminput.ShowDialog()
                 Call mFillData()
             Catch ex As System.Exception
+                MessageBox.Show(ex.Message, ex.Source, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
         End If

@@ -81,6 +81,7 @@ Public Class Express
                         End If
                     End If
                     If lr = r.Length Then
+                        If hadWord Then Throw New Exception("两个数值相郊!" & exp.Remove(0, i - word.Length))
                         r = r & SeleSearch(fname, operator1, word)
                         hadWord = True
                         wordCount += 1
@@ -126,7 +127,7 @@ Public Class Express
                     got = True
                 Case 4 ' " ", ", quto must ignore ,,,
                     i += 1
-                    char1 = exp.Substring(i, 1)
+                    If i < exp.Length Then char1 = exp.Substring(i, 1)
                     While getCharType(char1) <> 4 And i < exp.Length
                         word = word & char1
                         i += 1

@@ -88,7 +88,8 @@ Public Class FrmExport2
             Me.destls.Items.RemoveAt(al(i))
         Next
         For i = 0 To tmpal.Count - 1
-            Me.destls.Items.Add(tmpal(i))
+            ' tmpal is in reverse order, so it is appended from its end.
+            Me.destls.Items.Add(tmpal(tmpal.Count - 1 - i))
             Me.destls.SetSelected(Me.destls.Items.Count - 1, True)
         Next
         al.Clear()
@@ -153,7 +154,7 @@ Public Class FrmExport2
         End If
         For i = 0 To tmpal.Count - 1
             If ycFlag Then
-                Me.destls.Items.Add(tmpal(i))
+                Me.destls.Items.Add(tmpal(tmpal.Count - 1 - i))
                 Me.destls.SetSelected(Me.destls.Items.Count - 1, True)
             Else
                 Me.destls.Items.Insert(index, tmpal(i))

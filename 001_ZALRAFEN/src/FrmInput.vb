@@ -13,6 +13,11 @@ Public Class FrmInput
     End Sub
 
     Public Sub Status(ByVal mstat As Integer)
+        ' The update thread raises the event; the form's controls are changed on its own thread.
+        If InvokeRequired Then
+            If IsHandleCreated Then Invoke(New ehThreadStatusEventHandler(AddressOf Status), mstat)
+            Exit Sub
+        End If
         pg1.Value = 100
         If mstat = -1 Then
             Timer1.Enabled = False
@@ -25,59 +30,66 @@ Public Class FrmInput
 
     Private Sub mUpdateData()
         Timer1.Enabled = True
-        If Not IsNothing(ds) Then
-            ds.Clear()
-        End If
-        Dim objResult(), upResult() As webref1.SaveResult
+        Try
+            If Not IsNothing(ds) Then
+                ds.Clear()
+            End If
+            Dim objResult(), upResult() As webref1.SaveResult
 
-        If Not mupdateobject Is Nothing Then
-            upResult = ws.update(mupdateobject)
-        End If
-        If Not mnewobject Is Nothing Then
-            objResult = ws.create(mnewobject)
+            If Not mupdateobject Is Nothing Then
+                upResult = ws.update(mupdateobject)
+            End If
+            If Not mnewobject Is Nothing Then
+                objResult = ws.create(mnewobject)
 
-        End If
-        mUpdateStr = mUpdateStr & "远程更新情况：已更新" & vbCrLf
+            End If
+            mUpdateStr = mUpdateStr & "远程更新情况：已更新" & vbCrLf
 
-        If Not upResult Is Nothing Then
-            mUpdateStr = mUpdateStr & "共更新" & upResult.Length.ToString & "条记录，更新情况如下：" & vbCrLf
-            For Each result As webref1.SaveResult In upResult
-                mUpdateStr &= "记录ID:" & result.ID.ToString & vbCrLf
-                If result.success Then
-                    mUpdateStr &= "状态:成功" & vbCrLf
-                Else
-                    mUpdateStr &= "状态:失败" & vbCrLf
-                End If
-                If Not result.errors Is Nothing Then
-                    mUpdateStr &= "出错情况:" & vbCrLf
-                    For Each e As webref1.Errors In result.errors
-                        mUpdateStr &= "错误代码:" & e.StatusCode.ToString
-                        mUpdateStr &= "错误信息:" & e.message & vbCrLf
-                    Next
-                End If
-            Next
-        End If
-        If Not objResult Is Nothing Then
-            mUpdateStr = mUpdateStr & "共创建" & objResult.Length.ToString & "条记录，更新情况如下：" & vbCrLf
-            For Each result As webref1.SaveResult In objResult
-                mUpdateStr &= "记录ID:" & result.ID.ToString & vbCrLf
-                If result.success Then
-                    mUpdateStr &= "状态:成功" & vbCrLf
-                Else
-                    mUpdateStr &= "状态:失败" & vbCrLf
-                End If
-                If Not result.errors Is Nothing Then
-                    mUpdateStr &= "出错情况:" & vbCrLf
-                    For Each e As webref1.Errors In result.errors
-                        mUpdateStr &= "错误代码:" & e.StatusCode.ToString
-                        mUpdateStr &= "错误信息:" & e.message & vbCrLf
-                    Next
-                End If
-            Next
-        End If
-        mupdate.Text = mUpdateStr
-        RaiseEvent ehThreadStatus(1)
-        ds = ws.query(mSelectStr)
+            If Not upResult Is Nothing Then
+                mUpdateStr = mUpdateStr & "共更新" & upResult.Length.ToString & "条记录，更新情况如下：" & vbCrLf
+                For Each result As webref1.SaveResult In upResult
+                    mUpdateStr &= "记录ID:" & result.ID.ToString & vbCrLf
+                    If result.success Then
+                        mUpdateStr &= "状态:成功" & vbCrLf
+                    Else
+                        mUpdateStr &= "状态:失败" & vbCrLf
+                    End If
+                    If Not result.errors Is Nothing Then
+                        mUpdateStr &= "出错情况:" & vbCrLf
+                        For Each e As webref1.Errors In result.errors
+                            mUpdateStr &= "错误代码:" & e.StatusCode.ToString
+                            mUpdateStr &= "错误信息:" & e.message & vbCrLf
+                        Next
+                    End If
+                Next
+            End If
+            If Not objResult Is Nothing Then
+                mUpdateStr = mUpdateStr & "共创建" & objResult.Length.ToString & "条记录，更新情况如下：" & vbCrLf
+                For Each result As webref1.SaveResult In objResult
+                    mUpdateStr &= "记录ID:" & result.ID.ToString & vbCrLf
+                    If result.success Then
+                        mUpdateStr &= "状态:成功" & vbCrLf
+                    Else
+                        mUpdateStr &= "状态:失败" & vbCrLf
+                    End If
+                    If Not result.errors Is Nothing Then
+                        mUpdateStr &= "出错情况:" & vbCrLf
+                        For Each e As webref1.Errors In result.errors
+                            mUpdateStr &= "错误代码:" & e.StatusCode.ToString
+                            mUpdateStr &= "错误信息:" & e.message & vbCrLf
+                        Next
+                    End If
+                Next
+            End If
+            Invoke(New Action(Sub() mupdate.Text = mUpdateStr))
+            RaiseEvent ehThreadStatus(1)
+            ds = ws.query(mSelectStr)
+        Catch ex As Exception
+            ' A failed call is reported in the form instead of ending the program.
+            mUpdateStr &= ex.Message & vbCrLf
+            If IsHandleCreated Then Invoke(New Action(Sub() mupdate.Text = mUpdateStr))
+            RaiseEvent ehThreadStatus(-1)
+        End Try
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
@@ -126,8 +138,8 @@ Public Class FrmInput
             Timer1.Enabled = False
         Else
             If pg1.Value >= 100 Then
-                MsgBox("连接不上服务器！！", MsgBoxStyle.Critical, "警告")
                 Timer1.Enabled = False
+                MsgBox("连接不上服务器！！", MsgBoxStyle.Critical, "警告")
             End If
         End If
 

@@ -18,6 +18,11 @@ Public Class FrmLogin
 
     Private mExit As Boolean
     Public Sub Status(ByVal mstat As Integer)
+        ' The login thread raises the event; the form's controls are changed on its own thread.
+        If InvokeRequired Then
+            If IsHandleCreated Then Invoke(New ehThreadStatusEventHandler(AddressOf Status), mstat)
+            Exit Sub
+        End If
         pg1.Value = 100
         btnLogin.Enabled = True
         If mstat = -1 Then
@@ -25,19 +30,21 @@ Public Class FrmLogin
             MsgBox("用户名或密码错误!!", MsgBoxStyle.Critical, "警告")
         Else
             mExit = True
+            ' The timer closes the form, also when it had stopped at the time-out.
+            Timer1.Enabled = True
         End If
     End Sub
 
     Private Sub mGetServer()
         Dim tmpserver As String
         Try
-            pg1.Value = 0
+            Invoke(New Action(Sub() pg1.Value = 0))
             Timer1.Enabled = True
             Call mGetWs()
-            Dim tOrgName As String = mString.mTrim(tsorgname.Text)
+            Dim tOrgName As String = mString.mTrim(Invoke(New Func(Of String)(Function() tsorgname.Text)))
             Dim tPass As String
-            Dim tUserName As String = mString.mTrim(tsUserName.Text)
-            tPass = mString.mTrim(tsPassWord.Text)
+            Dim tUserName As String = mString.mTrim(Invoke(New Func(Of String)(Function() tsUserName.Text)))
+            tPass = mString.mTrim(Invoke(New Func(Of String)(Function() tsPassWord.Text)))
             tmpserver = ws.mGetiperver(tOrgName)
             ws.Url = "http://" & tmpserver & "/crm_server/crm_service.asmx"
             CurUserInfo = ws.login(tOrgName, tUserName, tPass)
@@ -94,6 +101,7 @@ Public Class FrmLogin
             Me.Dispose()
         Else
             If pg1.Value >= 100 Then
+                Timer1.Enabled = False
                 MsgBox("连接不上服务器！！", MsgBoxStyle.Critical, "警告")
                 btnLogin.Enabled = True
             End If

@@ -3,6 +3,11 @@ Public Class MSForms
     Public Event ehThreadStatus(ByVal mstat As Integer)
     Dim mExit As Boolean
     Public Sub Status(ByVal mstat As Integer)
+        ' The refresh thread raises the event; the page's controls are changed on its own thread.
+        If InvokeRequired Then
+            If IsHandleCreated Then Invoke(New ehThreadStatusEventHandler(AddressOf Status), mstat)
+            Exit Sub
+        End If
         pg1.Value = 100
         btnGet.Enabled = True
         If mstat = -1 Then
@@ -41,37 +46,42 @@ Public Class MSForms
     End Sub
     Private Sub mGetServer()
         Dim recType As String
-        mGetWs()
+        Try
+            mGetWs()
 
-        pg1.Value = 0
-        Timer1.Enabled = True
+            Invoke(New Action(Sub() pg1.Value = 0))
+            Timer1.Enabled = True
 
-        mTabValue = Nothing
-        Dim globalsResult As webref1.DescribeGlobalResult = ws.describeGlobal()
-        If Not globalsResult Is Nothing Then
-            If Not globalsResult.types Is Nothing Then
-                For Each recType In globalsResult.types
-                    If mTabValue Is Nothing Then
-                        ReDim mTabValue(0)
-                        ReDim globaltab(0)
-                    Else
-                        ReDim Preserve mTabValue(mTabValue.Length)
-                        ReDim Preserve globaltab(globaltab.Length)
-                    End If
-                    Dim giResult As webref1.DescribeSObjectResult = ws.describeSObject(recType)
-                    mTabValue(mTabValue.Length - 1) = giResult.name
-                    GlobalList.Items.Add(giResult.label)
-                    globaltab(globaltab.Length - 1) = giResult
-                Next
+            mTabValue = Nothing
+            Dim globalsResult As webref1.DescribeGlobalResult = ws.describeGlobal()
+            If Not globalsResult Is Nothing Then
+                If Not globalsResult.types Is Nothing Then
+                    For Each recType In globalsResult.types
+                        If mTabValue Is Nothing Then
+                            ReDim mTabValue(0)
+                            ReDim globaltab(0)
+                        Else
+                            ReDim Preserve mTabValue(mTabValue.Length)
+                            ReDim Preserve globaltab(globaltab.Length)
+                        End If
+                        Dim giResult As webref1.DescribeSObjectResult = ws.describeSObject(recType)
+                        mTabValue(mTabValue.Length - 1) = giResult.name
+                        Invoke(New Action(Sub() GlobalList.Items.Add(giResult.label)))
+                        globaltab(globaltab.Length - 1) = giResult
+                    Next
+                End If
             End If
-        End If
-        If GlobalList.Items.Count < 1 Then
-            btnNext.Enabled = False
+            If GlobalList.Items.Count < 1 Then
+                Invoke(New Action(Sub() btnNext.Enabled = False))
+                RaiseEvent ehThreadStatus("-1")
+            Else
+                Invoke(New Action(Sub() btnNext.Enabled = True))
+                RaiseEvent ehThreadStatus("1")
+            End If
+        Catch ex As Exception
+            ' A failed call shows that there are no objects instead of ending the program.
             RaiseEvent ehThreadStatus("-1")
-        Else
-            btnNext.Enabled = True
-            RaiseEvent ehThreadStatus("1")
-        End If
+        End Try
     End Sub
     Private Sub btnGet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGet.Click
         globaltab = Nothing
@@ -98,9 +108,9 @@ Public Class MSForms
             Exit Sub
         End If
         If pg1.Value >= 100 Then
+            Timer1.Enabled = False
             MsgBox("连接不上服务器！！", 16, "警告")
             btnGet.Enabled = True
-            Timer1.Enabled = False
         End If
     End Sub
 End Class

@@ -74,9 +74,10 @@ Public Class mXml
         Dim Filename As String
         Filename = GetPath() & "\" & TableName & ".xml"
         Dim fs As New System.IO.FileStream(Filename, IO.FileMode.Create)
-        Dim xmlout As New XmlTextWriter(fs, System.Text.Encoding.Unicode)
-        Ds.WriteXml(xmlout)
-        xmlout.Close()
+        ' Closing the writer closes the file, also when WriteXml fails.
+        Using xmlout As New XmlTextWriter(fs, System.Text.Encoding.Unicode)
+            Ds.WriteXml(xmlout)
+        End Using
 
     End Sub
     ''' <summary>
@@ -90,9 +91,9 @@ Public Class mXml
 
             Dim fs As New System.IO.FileStream(Filename, IO.FileMode.Open)
             'FileMode.Open，要求打开一个已存在的文件，若不存在则抛出异常；
-            Dim xmlReader As New XmlTextReader(fs)
-            Ds.ReadXml(xmlReader)
-            xmlReader.Close()
+            Using xmlReader As New XmlTextReader(fs)
+                Ds.ReadXml(xmlReader)
+            End Using
             ReadXmlToDataSet = Ds
         Catch ex As Exception
             ReadXmlToDataSet = Nothing 'defaultvalue
@@ -130,8 +131,10 @@ Public Class mXml
         Dim rt As XmlElement
         For Each s In InitXml
             rt = mCreateItem(doc, s)
+            doc.DocumentElement.AppendChild(rt)
         Next
         doc.Save(xmlout)
+        xmlout.Close()
     End Sub
 
     Public Function mReadXml(ByVal DataType As String) As mXml.mXmlItem()

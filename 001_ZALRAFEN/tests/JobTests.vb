@@ -8,8 +8,11 @@ Public Class JobTests
     Private ReadOnly buttons As CommandBarControls
     Private ReadOnly ui As New UiDriver
     Private report As String
+    Private ReadOnly globals As Type = GetType(Connect).Assembly.GetType("_ZALRAFEN.GlobalFunction")
 
     Public Sub New()
+        ' As under a debugger: a form's control touched from another thread throws.
+        Control.CheckForIllegalCrossThreadCalls = True
         app.ActiveWorkbook = New Excel.Workbook
         addin.OnConnection(app, ext_ConnectMode.ext_cm_Startup, Nothing, Nothing)
         addin.OnStartupComplete(Nothing)
@@ -92,7 +95,7 @@ Public Class JobTests
     ' The update dialog: checks what it lists, sends it, keeps its report once the query has run
     ' again, and closes.
     Private Sub AddSend(ByVal check As Action)
-        Dim data As Reflection.FieldInfo = GetType(Connect).Assembly.GetType("_ZALRAFEN.GlobalFunction").GetField("ds")
+        Dim data As Reflection.FieldInfo = globals.GetField("ds")
         Dim before As Object = Nothing
         ui.Add(Ready("FrmInput", "Button1"),
                Sub()
@@ -135,6 +138,29 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub LoginTimeOutIsShownOnce()
+        Dim shown As Date
+        ui.Add(Ready("FrmLogin", "pg1"),
+               Sub()
+                   ' A login that has run for 99 seconds.
+                   Dim login As Form = UiDriver.Form("FrmLogin")
+                   UiDriver.Find("FrmLogin", "pg1").Value = 99
+                   login.GetType().GetProperty("Timer1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(login).Enabled = True
+               End Sub)
+        ui.Add(Function() UiDriver.Box("警告") IsNot Nothing,
+               Sub()
+                   BoxSays("警告", "连接不上服务器！！")()
+                   shown = Now
+               End Sub)
+        ui.Add(Function() Now > shown.AddSeconds(2.5),
+               Sub()
+                   Assert.Null(UiDriver.Box("警告"))
+                   UiDriver.Find("FrmLogin", "Button2").PerformClick()
+               End Sub)
+        Press(1)
+    End Sub
+
+    <Fact>
     Public Sub QueryFillsTheSheet()
         LogIn()
         AddPickObject("客户")
@@ -172,13 +198,18 @@ Public Class JobTests
                    move(dest, "市场份额", "btnBottom")
                    move(dest, "城市", "btnPrev")
                    Assert.Equal(New Object() {"城市", "客户名称", "市场份额"}, dest.Items.Cast(Of Object).ToArray())
+                   dest.SetSelected(1, True)
+                   UiDriver.Find("mainExport", "btnBottom").PerformClick()
+                   Assert.Equal(New Object() {"市场份额", "城市", "客户名称"}, dest.Items.Cast(Of Object).ToArray())
+                   UiDriver.Find("mainExport", "btnNext").PerformClick()
+                   Assert.Equal(New Object() {"市场份额", "城市", "客户名称"}, dest.Items.Cast(Of Object).ToArray())
                    move(dest, "城市", "btnDel")
                    Assert.Equal(New Object() {"员工人数", "城市"}, source.Items.Cast(Of Object).ToArray())
                    UiDriver.Find("mainExport", "btnGo").PerformClick()
                End Sub)
         AddSearch(Nothing, Nothing, "")
         Press(2)
-        Assert.Equal(New String() {"编号", "客户名称", "市场份额", ""}, Cells("A1", "B1", "C1", "D1"))
+        Assert.Equal(New String() {"编号", "市场份额", "客户名称", ""}, Cells("A1", "B1", "C1", "D1"))
     End Sub
 
     <Fact>
@@ -209,6 +240,8 @@ Public Class JobTests
         AddSend(Sub()
                     Assert.Contains("共修改1条记录", UiDriver.Find("FrmInput", "mupdate").Text)
                     Assert.Contains("共新建1条记录", UiDriver.Find("FrmInput", "mupdate").Text)
+                    Dim made As _ZALRAFEN.webref1.sObject() = globals.GetField("mnewobject").GetValue(Nothing)
+                    Assert.Equal(New String() {"title=展会合作", "amount=30000"}, made(0).fields.Select(Function(f) f.fieldname & "=" & f.fieldvalue).ToArray())
                 End Sub)
         Press(3)
         Assert.Contains("共更新1条记录，更新情况如下：" & vbCrLf & "记录ID:3" & vbCrLf & "状态:成功", report)
@@ -236,5 +269,37 @@ Public Class JobTests
         Press(3)
         Assert.Contains("记录ID:4" & vbCrLf & "状态:失败" & vbCrLf & "出错情况:" & vbCrLf & "错误代码:INVALID_FIELD_VALUE错误信息:不是数字: probability=abc", report)
         Assert.Equal(New String() {"4", "50"}, Cells("A2", "B2"))
+    End Sub
+
+    <Fact>
+    Public Sub AServiceThatCannotBeReachedIsReported()
+        LogIn()
+        AddPickObject("销售机会")
+        AddPickFields("可能性")
+        AddSearch("可能性", "等于", "50")
+        Press(2)
+        app.ActiveWorkbook.ActiveSheet.Range("B2").Value = "55"
+        Dim service As _ZALRAFEN.webref1.Crm_Service = globals.GetField("ws").GetValue(Nothing)
+        Dim url As String = service.Url
+        service.Url = "http://127.0.0.1:9/crm_server/crm_service.asmx"
+        Try
+            ui.Add(Ready("FrmInput", "Button1"), Sub() UiDriver.Find("FrmInput", "Button1").PerformClick())
+            ui.Add(Function() UiDriver.Box("警告") IsNot Nothing, BoxSays("警告", "没有可访问对象!!"))
+            ui.Add(Function() UiDriver.Box("警告") Is Nothing,
+                   Sub()
+                       report = UiDriver.Find("FrmInput", "mupdate").Text
+                       UiDriver.Find("FrmInput", "Button3").PerformClick()
+                   End Sub)
+            Press(3)
+            Assert.StartsWith("远程更新情况：未更新" & vbCrLf & "共修改1条记录", report)
+            Assert.DoesNotContain("已更新", report)
+            ui.Add(Ready("mainExport", "btnGet"), Sub() UiDriver.Find("mainExport", "btnGet").PerformClick())
+            ui.Add(Function() UiDriver.Box("警告") IsNot Nothing, BoxSays("警告", "没有可访问对象!!"))
+            ui.Add(Function() UiDriver.Box("警告") Is Nothing AndAlso UiDriver.Find("mainExport", "btnGet").Enabled,
+                   Sub() UiDriver.Find("mainExport", "Button2").PerformClick())
+            Press(2)
+        Finally
+            service.Url = url
+        End Try
     End Sub
 End Class
