@@ -17,6 +17,8 @@ Public Class FrmLogin
     Public Event ehThreadStatus(ByVal mstat As Integer)
 
     Private mExit As Boolean
+    ' The error of a failed server lookup or login call, shown instead of the wrong-password box.
+    Private mError As String
     Public Sub Status(ByVal mstat As Integer)
         ' The login thread raises the event; the form's controls are changed on its own thread.
         If InvokeRequired Then
@@ -27,7 +29,8 @@ Public Class FrmLogin
         btnLogin.Enabled = True
         If mstat = -1 Then
             Timer1.Enabled = False
-            MsgBox("用户名或密码错误!!", MsgBoxStyle.Critical, "警告")
+            MsgBox(IIf(mError Is Nothing, "用户名或密码错误!!", mError), MsgBoxStyle.Critical, "警告")
+            mError = Nothing
         Else
             mExit = True
             ' The timer closes the form, also when it had stopped at the time-out.
@@ -72,6 +75,7 @@ Public Class FrmLogin
                 mRet = -1
             End If
         Catch ee As Exception
+            mError = ee.Message
         Finally
         End Try
         RaiseEvent ehThreadStatus(CInt(mRet))
