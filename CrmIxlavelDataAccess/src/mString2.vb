@@ -168,7 +168,7 @@ Public Class mString2
         Dim arr As String
         i = 0 '起始插入位置 
         CurPos = 0 '已插入次数 
-        Do While 1
+        Do While True
             i = InputString.IndexOf(MatchString, i)
             If i = -1 Then Exit Do
             i = i + MatchString.Length
@@ -200,9 +200,9 @@ Public Class mString2
         End If
 
         Do While True
-            varPos = InStr(varNextPos, InputString, StartString, 1)
+            varPos = InStr(varNextPos, InputString, StartString, CompareMethod.Text)
             If (varPos = 0) Then Exit Do
-            varEnd = InStr(varPos + 1, InputString, EndString, 1)
+            varEnd = InStr(varPos + 1, InputString, EndString, CompareMethod.Text)
             If (varEnd = 0) Then Exit Do
             varLen = varEnd - varPos
             If varLen < 1 Then Exit Do
@@ -233,9 +233,9 @@ Public Class mString2
         End If
 
         Do While True
-            varPos = InStr(varNextPos, InputString, StartString, 1)
+            varPos = InStr(varNextPos, InputString, StartString, CompareMethod.Text)
             If (varPos = 0) Then Exit Do
-            varEnd = InStr(varPos + 1, InputString, EndString, 1)
+            varEnd = InStr(varPos + 1, InputString, EndString, CompareMethod.Text)
             If (varEnd = 0) Then Exit Do
             varLen = varEnd - varPos
             If varLen < 1 Then Exit Do
@@ -261,9 +261,9 @@ Public Class mString2
         Dim varNextPos As Integer = 1
         Do While True
             varOldStr = InputString
-            varPos = InStr(varNextPos, InputString, StartString, 1)
+            varPos = InStr(varNextPos, InputString, StartString, CompareMethod.Text)
             If (varPos = 0) Then Exit Do
-            varEnd = InStr(varPos, InputString, EndString, 1)
+            varEnd = InStr(varPos, InputString, EndString, CompareMethod.Text)
             If (varEnd = 0) Then Exit Do
             varOldStr = Mid(InputString, varPos, varEnd - varPos)
             InputString = Replace(InputString, varOldStr, ReplaceString)

@@ -12,7 +12,7 @@ Public Class MSForms
         btnGet.Enabled = True
         If mstat = -1 Then
             Timer1.Enabled = False
-            MsgBox("没有可访问对象!!", 16, "警告")
+            MsgBox("没有可访问对象!!", MsgBoxStyle.Critical, "警告")
         Else
             mExit = True
         End If
@@ -109,7 +109,7 @@ Public Class MSForms
         End If
         If pg1.Value >= 100 Then
             Timer1.Enabled = False
-            MsgBox("连接不上服务器！！", 16, "警告")
+            MsgBox("连接不上服务器！！", MsgBoxStyle.Critical, "警告")
             btnGet.Enabled = True
         End If
     End Sub
