@@ -2,7 +2,6 @@ Imports Crm_Ixlavel.DataAccess.mFormat
 Imports Crm_Ixlavel.DataAccess.mExeSQL
 Imports Crm_Ixlavel.DataAccess.mString
 Imports Crm_Ixlavel.DataAccess.mGlobals
-Imports Crm_Ixlavel.DataAccess.mFileEx
 Imports System.Drawing
 Imports System.Web.Mail
 
@@ -428,7 +427,6 @@ Public Class mExeSQL
     Private AccessConnstr As String = "provider=Microsoft.Jet.OLEDB.4.0;data source={0};"
     Private mlog As Boolean
     Public Sub New()
-        Dim tGlobals As New mGlobals
         dsn = mGetConfigure("ConnectionString")
         ' Errors are logged only when the mylog setting is exactly "1".
         If mGetConfigure("mylog") = "1" Then mlog = True

@@ -104,8 +104,6 @@ Public Class mImage
         Dim mThumb As Stream
         Dim mWidth As Double
         Dim mBitmap As New Bitmap(mStream)
-        Dim g As New mGlobals
-        Dim f As New mFile
         mFile.mCreatePath(mGlobals.mGetConfigure("ImagePath"), errmsg)
         mFile.mCreatePath(mGlobals.mGetConfigure("SmallImagePath"), errmsg)
         mImgPath = mGlobals.mGetConfigure("ImagePath") & mId & ".jpg"
@@ -125,6 +123,5 @@ Public Class mImage
             errmsg = ex.Message.ToString()
         End Try
         mBitmap.Dispose()
-        f = Nothing
     End Sub
 End Class

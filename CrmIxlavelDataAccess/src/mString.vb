@@ -29,7 +29,6 @@ Public Class mString
 
     Public Shared Function mFilterImg(ByRef shtml As String) As String
         Dim sweburl As String = mGlobals.mGetConfigure("WebURL")
-        Dim simgpath As String = mGlobals.mGetConfigure("UserImgPath")
         Dim mImgSrc As String = mString2.mGetImgSrc(shtml)
         Dim mImgnew As String
         If mImgSrc <> "" Then

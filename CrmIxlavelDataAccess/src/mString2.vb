@@ -6,7 +6,6 @@ Public Class mString2
 
     Public Shared Function mFilterImg(ByRef shtml As String) As String
         Dim sweburl As String = mGlobals.mGetConfigure("WebURL")
-        Dim simgpath As String = mGlobals.mGetConfigure("UserImgPath")
         Dim mImgSrc As String = mGetImgSrc(shtml)
         If mImgSrc <> "" Then
             Dim mImgArr() As String = mImgSrc.Split(",")

@@ -31,7 +31,6 @@ Public Class mZip
 
     Public Sub mExtract(ByVal mFilePath As String, ByRef mExtract As ArrayList)
         Dim mCreatePath As String
-        Dim f As New mFile
         Dim mFileName As String
         mFile.mCreatePath(mFilePath, mCreatePath)
         For Each mEntity As C1ZipEntry In m_Zip.Entries

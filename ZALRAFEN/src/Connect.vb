@@ -23,8 +23,6 @@ Imports Crm_Ixlavel.DataAccess
 	Private MenuBarItem As Microsoft.Office.Core.CommandBarControl
 
 	Private rng As Excel.Range
-	Private rng1 As Excel.Range
-    Private rng2 As Excel.Range
 
     Private misPass As Boolean
 
@@ -32,7 +30,6 @@ Imports Crm_Ixlavel.DataAccess
 	Private Sub RemoveMenus(ByVal Caption As String)
 		Try
 			Dim NumMenus As Integer
-			Dim BarMenu As CommandBarPopup
 			Dim BarFound As Boolean
 			Dim Bar As CommandBar
 
@@ -64,7 +61,6 @@ Imports Crm_Ixlavel.DataAccess
 	''' </summary>
 	Private Sub InitMenuBarItems(ByVal Caption As String)
 		Try
-			Dim MenuBar As Microsoft.Office.Core.CommandBarControl
 			Call RemoveMenus(Caption)
 
 			MainMenuBar = ThisApplication.CommandBars("Worksheet Menu Bar")
@@ -74,9 +70,8 @@ Imports Crm_Ixlavel.DataAccess
 
 			'Add original menu bar
 			With MenuBarItem
-				MenuBar = MenuBarItem
-				MenuBar.Caption = Caption
-				MenuBar.Visible = True
+				.Caption = Caption
+				.Visible = True
 			End With
 		Catch ex As System.Exception
 			MessageBox.Show(ex.Message, ex.Source, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -194,19 +189,13 @@ Imports Crm_Ixlavel.DataAccess
             Try
                 Dim dr As DataRow
                 Dim dt As DataTable
-                Dim dc As DataColumn
-                Dim mcols As Integer
-                Dim mexists As Boolean
                 Dim mcol As Integer, mrow As Integer
                 Dim mHasChange As Boolean
                 Dim mFrminput As New FrmInput
                 Dim mwsheet As Excel.Worksheet
-                Dim mupdate() As String
                 Dim mid As String
-                Dim mupdateext() As String
                 Dim mupdateindex As Integer
                 Dim mloc As String
-                Dim msObject As webref1.sObject
                 mwsheet = CType(ThisWorkbook.ActiveSheet, Excel.Worksheet)
                 ' Both lists start empty on every scan so rows from an earlier update are not
                 ' carried over.
@@ -250,18 +239,10 @@ Imports Crm_Ixlavel.DataAccess
 
                             Next
                         Else
-                            If mupdate Is Nothing Then
-                                ReDim mupdate(0)
-                            Else
-                                ReDim Preserve mupdate(UBound(mupdate) + 1)
-                            End If
-                            mupdate(UBound(mupdate)) = mid
                             For Each dr In dt.Rows
-                                mexists = False
                                 ' Ids are trimmed and lowercased on both sides. Only the first
                                 ' downloaded row with a matching id is used.
                                 If mTrim(dr("id")).ToLower = mid Then
-                                    mexists = True
                                     mHasChange = False
                                     ' Column 0 is the id column and is never compared or sent.
                                     For mcol = 1 To dt.Columns.Count - 1
@@ -376,7 +357,6 @@ Imports Crm_Ixlavel.DataAccess
         Dim mwsheet As Excel.Worksheet
         Dim dr As DataRow
         Dim dt As DataTable
-        Dim dc As DataColumn
         Dim mcol As Integer, mrow As Integer
         Dim mloc As String
         mwsheet = CType(ThisWorkbook.ActiveSheet, Excel.Worksheet)

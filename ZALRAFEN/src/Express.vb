@@ -1,6 +1,5 @@
 Public Class Express
     Dim exp As String
-    Dim p As Integer
     Dim fname As String
     Dim operator1 As String
     Dim wordCount As Integer
@@ -145,7 +144,6 @@ Public Class Express
         End While
         p = p + i
         getOneWord = word
-        Exit Function
 
     End Function
 

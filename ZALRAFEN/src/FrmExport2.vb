@@ -191,9 +191,8 @@ Public Class FrmExport2
         If mFields Is Nothing OrElse mFields.Length < 1 Then
             MsgBox("字段不能为空!!", MsgBoxStyle.Critical, "警告")
         Else
-            Dim mcount As Integer = mFields.Length
             ' The count is returned as text, so three fields give "3".
-            mRet = CStr(mcount)
+            mRet = CStr(mFields.Length)
             CType(Me.ParentForm(), mainExport).mOpen("3")
         End If
     End Sub

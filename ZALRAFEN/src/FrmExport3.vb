@@ -59,10 +59,7 @@ Public Class FrmExport3
     End Sub
 
     Private Function mGetFilter(ByVal fd As String, ByVal op As String, ByVal value As String) As String
-        Dim ex As New Express
-        Dim str As String = ex.getExpress(fd, op, value)
-        ex = Nothing
-        Return str
+        Return New Express().getExpress(fd, op, value)
     End Function
 
     Private Function mGetWhereStr() As String
@@ -85,8 +82,6 @@ Public Class FrmExport3
 
                         mstr &= " and " & Replace(mGetFilter(strfd, strop, strva), "'", "")
                     Case Else
-                        strva = mTrim(mSearch.Item(i).mva.Text)
-
                         mstr = mstr & " and " & mGetFilter(strfd, strop, strva)
                 End Select
             End If

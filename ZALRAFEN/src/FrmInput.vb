@@ -1,5 +1,4 @@
 Imports Crm_Ixlavel.DataAccess
-Imports dotnet = Microsoft.Office.Core
 Public Class FrmInput
     Public Event ehThreadStatus(ByVal mstat As Integer)
 

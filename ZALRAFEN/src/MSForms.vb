@@ -73,14 +73,14 @@ Public Class MSForms
             End If
             If GlobalList.Items.Count < 1 Then
                 Invoke(New Action(Sub() btnNext.Enabled = False))
-                RaiseEvent ehThreadStatus("-1")
+                RaiseEvent ehThreadStatus(-1)
             Else
                 Invoke(New Action(Sub() btnNext.Enabled = True))
-                RaiseEvent ehThreadStatus("1")
+                RaiseEvent ehThreadStatus(1)
             End If
         Catch ex As Exception
             ' A failed call shows that there are no objects instead of ending the program.
-            RaiseEvent ehThreadStatus("-1")
+            RaiseEvent ehThreadStatus(-1)
         End Try
     End Sub
     Private Sub btnGet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGet.Click
