@@ -65,7 +65,7 @@ Public Class ValidateCode
 End Class
 
 Public Class mImage
-    Private Function createThumnail(ByVal ImageStream As Stream, ByVal tWidth As Double, ByVal tHeight As Double) As Stream
+    Private Function createThumbnail(ByVal ImageStream As Stream, ByVal tWidth As Double, ByVal tHeight As Double) As Stream
         ' The upload was read already for its size, so it is read again from its start.
         ImageStream.Position = 0
         Dim mSource As Image = Image.FromStream(ImageStream)
@@ -111,11 +111,11 @@ Public Class mImage
         mWidth = mBitmap.Width
         mHeight = mBitmap.Height
         Try
-            mThumb = createThumnail(mStream, mWidth, mHeight)
+            mThumb = createThumbnail(mStream, mWidth, mHeight)
             mBitmap.Dispose()
             mBitmap = New Bitmap(mThumb)
             mBitmap.Save(mImgPath)
-            mThumb = createThumnail(mStream, mWidth / 2, mHeight / 2)
+            mThumb = createThumbnail(mStream, mWidth / 2, mHeight / 2)
             mBitmap.Dispose()
             mBitmap = New Bitmap(mThumb)
             mBitmap.Save(mSmallPath)

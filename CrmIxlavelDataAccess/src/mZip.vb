@@ -30,9 +30,9 @@ Public Class mZip
     End Sub
 
     Public Sub mExtract(ByVal mFilePath As String, ByRef mExtract As ArrayList)
-        Dim mCreatePath As String
+        Dim errmsg As String
         Dim mFileName As String
-        mFile.mCreatePath(mFilePath, mCreatePath)
+        mFile.mCreatePath(mFilePath, errmsg)
         For Each mEntity As C1ZipEntry In m_Zip.Entries
             mFileName = mEntity.FileName
             If mIsUnderPath(mFilePath, mFilePath & mFileName) Then

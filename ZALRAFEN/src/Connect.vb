@@ -13,9 +13,9 @@ Imports Crm_Ixlavel.DataAccess
 	Friend WithEvents ThisWorkbook As Excel.Workbook
 	Friend WithEvents ThisApplication As Excel.Application
 
-	Private WithEvents MenuItem1 As CommandBarButton
-	Private WithEvents MenuItem2 As CommandBarButton
-	Private WithEvents MenuItem3 As CommandBarButton
+	Private WithEvents QueryMenuItem As CommandBarButton
+	Private WithEvents UpdateMenuItem As CommandBarButton
+	Private WithEvents LoginMenuItem As CommandBarButton
 	Private applicationObject As Object
 	Private addInInstance As Object
 
@@ -112,13 +112,13 @@ Imports Crm_Ixlavel.DataAccess
     ''' </summary>
     Private Sub mCreateMenu()
         Call InitMenuBarItems("800CRM远程数据管理")
-        Me.MenuItem3 = Me.CreateButton(MenuBarItem, "远程登陆")
-        Me.MenuItem1 = Me.CreateButton(MenuBarItem, "远程数据查询")
-        Me.MenuItem2 = Me.CreateButton(MenuBarItem, "远程数据更新")
+        Me.LoginMenuItem = Me.CreateButton(MenuBarItem, "远程登陆")
+        Me.QueryMenuItem = Me.CreateButton(MenuBarItem, "远程数据查询")
+        Me.UpdateMenuItem = Me.CreateButton(MenuBarItem, "远程数据更新")
 
         If misPass = False Then
-            Me.MenuItem2.Enabled = False
-            Me.MenuItem1.Enabled = False
+            Me.UpdateMenuItem.Enabled = False
+            Me.QueryMenuItem.Enabled = False
         End If
 
 
@@ -154,7 +154,7 @@ Imports Crm_Ixlavel.DataAccess
 
     End Sub
 
-    Private Sub MenuItem3_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles MenuItem3.Click
+    Private Sub LoginMenuItem_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles LoginMenuItem.Click
         If mCheckOnline() = False Then
 
             MessageBox.Show("不能连接上800CRM服务器,请检查您的网络是否连接上Internet", "错误信息", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -172,14 +172,14 @@ Imports Crm_Ixlavel.DataAccess
             End If
 
 
-            Me.MenuItem2.Enabled = True
-            Me.MenuItem1.Enabled = True
+            Me.UpdateMenuItem.Enabled = True
+            Me.QueryMenuItem.Enabled = True
 
         End If
 
 
     End Sub
-    Private Sub MenuItem2_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles MenuItem2.Click
+    Private Sub UpdateMenuItem_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles UpdateMenuItem.Click
         If mCheckOnline() = False Then
 
             MessageBox.Show("不能连接上800CRM服务器,请检查您的网络是否连接上Internet", "错误信息", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -394,7 +394,7 @@ Imports Crm_Ixlavel.DataAccess
         rng.EntireRow.Select()
 
     End Sub
-    Private Sub MenuItem1_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles MenuItem1.Click
+    Private Sub QueryMenuItem_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles QueryMenuItem.Click
         If mCheckOnline() = False Then
 
             MessageBox.Show("不能连接上800CRM服务器,请检查您的网络是否连接上Internet", "错误信息", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -44,7 +44,7 @@ Public Class MSForms
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         CType(Me.ParentForm, mainExport).mClose()
     End Sub
-    Private Sub mGetServer()
+    Private Sub mGetObjects()
         Dim recType As String
         Try
             mGetWs()
@@ -86,7 +86,7 @@ Public Class MSForms
     Private Sub btnGet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGet.Click
         globaltab = Nothing
         GlobalList.Items.Clear()
-        Dim td As New System.Threading.Thread(AddressOf mGetServer)
+        Dim td As New System.Threading.Thread(AddressOf mGetObjects)
         RemoveHandler Me.ehThreadStatus, AddressOf Me.Status
         AddHandler Me.ehThreadStatus, AddressOf Me.Status
 
