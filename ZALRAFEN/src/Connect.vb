@@ -148,9 +148,7 @@ Imports Crm_Ixlavel.DataAccess
         applicationObject = application
         addInInstance = addInInst
 
-        ' The cast gives the WithEvents field a typed Excel.Application, which is what lets the
-        ' WindowActivate handler attach.
-        ThisApplication = CType(application, Excel.Application)
+        ThisApplication = application
 
     End Sub
 

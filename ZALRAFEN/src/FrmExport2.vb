@@ -24,10 +24,9 @@ Public Class FrmExport2
     End Sub
 
     Private Sub FrmExport2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' ParentForm must be a mainExport or the cast throws. Enter then triggers btnGo and Esc
-        ' triggers Button7.
-        CType(Me.ParentForm(), mainExport).AcceptButton = Me.btnGo
-        CType(Me.ParentForm(), mainExport).CancelButton = Me.Button7
+        ' Enter triggers btnGo and Esc triggers Button7.
+        Me.ParentForm.AcceptButton = Me.btnGo
+        Me.ParentForm.CancelButton = Me.Button7
         ' Cleared on every load so btnGo builds the field list afresh.
         mFields = Nothing
         If Not IsNothing(tab) Then

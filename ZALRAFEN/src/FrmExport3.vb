@@ -47,8 +47,8 @@ Public Class FrmExport3
     End Sub
 
     Private Sub FrmExport3_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        CType(ParentForm, mainExport).AcceptButton = Me.btnSearch
-        CType(ParentForm, mainExport).CancelButton = Me.Button7
+        ParentForm.AcceptButton = Me.btnSearch
+        ParentForm.CancelButton = Me.Button7
         mSearch = New SearchBar(g1)
         mBind()
         mSearch.mAddSearch(mOp, mfd)

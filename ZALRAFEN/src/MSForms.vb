@@ -19,8 +19,8 @@ Public Class MSForms
     End Sub
 
     Private Sub MSForms_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        CType(Me.ParentForm, mainExport).AcceptButton = btnGet
-        CType(Me.ParentForm, mainExport).CancelButton = Button2
+        Me.ParentForm.AcceptButton = btnGet
+        Me.ParentForm.CancelButton = Button2
         If Not globaltab Is Nothing Then
             mTabValue = Nothing
             Dim tab As webref1.DescribeSObjectResult

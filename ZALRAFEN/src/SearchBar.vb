@@ -52,7 +52,7 @@ Public Class SearchBar
         Dim s As Con
         ' Taken before List.Add, so v is the new row's zero-based index, used in control names;
         ' the label shows it plus one.
-        v = (Count).ToString
+        v = Count.ToString
         Dim t, l As Integer
         If Count = 0 Then
             t = 20
